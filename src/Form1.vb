@@ -203,8 +203,8 @@ Public Class Form1
                         End If
 
                         strOutRec = strOutRec & """" & "1" & """" & ";"                    ' TypeNr  1 = klant, 2 = leverancier;
-                        strOutRec = strOutRec & """" & stratoARec(2) & """" & ";"         '"Product naam"
                         strOutRec = strOutRec & """" & "" & """" & ";"                     'Relatie Type
+                        strOutRec = strOutRec & """" & stratoARec(2) & """" & ";"         '"Product naam"
                         strOutRec = strOutRec & """" & "ja" & """" & ";"                   '"Actief";
                         strOutRec = strOutRec & """" & stratoARec(1) & """" & ";"         '"Eigen referentie";
                         strOutRec = strOutRec & """" & "FRST" & """" & ";"               '"Incasso type";
