@@ -172,13 +172,13 @@ Public Class Form1
                         strOutRec = strOutRec & """" & "" & """" & ";"                     '"Naam2";
 
                         strOutRec = strOutRec & """" & stratoARec(17) & """" & ";"        '"Naam3"; "Firma"
-                        strOutRec = strOutRec & """" & stratoARec(12) & """" & ";"        '"Aanhef";" Anrede
+                        strOutRec = strOutRec & """" & stratoARec(13) & """" & ";"        '"Aanhef";" Anrede
                         strOutRec = strOutRec & """" & stratoARec(19) & """" & ";"        '"Adres1"; "PostAdresZei"
                         strOutRec = strOutRec & """" & stratoARec(20) & """" & ";"        '"Adres2"; "PostAdresNr"
-                        strOutRec = strOutRec & """" & stratoARec(22) & """" & ";"        '"Postcode"; "PLZ"
-                        strOutRec = strOutRec & """" & stratoARec(23) & """" & ";"        '"Plaats"; "Ort"
+                        strOutRec = strOutRec & """" & stratoARec(23) & """" & ";"        '"Postcode"; "PLZ"
+                        strOutRec = strOutRec & """" & stratoARec(24) & """" & ";"        '"Plaats"; "Ort"
 
-                        strOutRec = strOutRec & """" & stratoARec(24) & """" & ";"        '"land"
+                        strOutRec = strOutRec & """" & stratoARec(25) & """" & ";"        '"land"
 
                         strOutRec = strOutRec & """" & stratoARec(31) & """" & ";"        '"Telefoon"; "Telefon"
                         strOutRec = strOutRec & """" & stratoARec(35) & """" & ";"        '"Fax"; "Mobil"
@@ -187,14 +187,14 @@ Public Class Form1
                         strOutRec = strOutRec & """" & "" & """" & ";"                     '"Rekening";
                         strOutRec = strOutRec & """" & stratoARec(42) & """" & ";"        '"IBAN";
                         strOutRec = strOutRec & """" & stratoARec(43) & """" & ";"        '"SWIFT BIC";
-                        strOutRec = strOutRec & """" & stratoARec(24) & """" & ";"        '"Landcode";
+                        strOutRec = strOutRec & """" & stratoARec(25) & """" & ";"        '"Landcode";
                         strOutRec = strOutRec & """" & stratoARec(27) & """" & ";"        '"BTW-nummer";
 
                         ' VAT rule: country "NL" gives 21.00. Otherwise a product code containing
                         ' "klant" (ToLower makes the test case-insensitive) also gives 21.00.
                         ' Anything else gives "0". The two values are written in different
                         ' formats, "21.00" and "0".
-                        If stratoARec(24) = "NL" Then                                      ' voor Nederland altijd 21% BTW percentage
+                        If stratoARec(25) = "NL" Then                                      ' voor Nederland altijd 21% BTW percentage
                             strOutRec = strOutRec & """" & "21.00" & """" & ";"           '"BTW % (0,6,19)";
                         ElseIf InStr(stratoARec(2).ToLower, "klant") <> 0 Then            ' Iedereen met 'klant' in de Produktcode heeft een 21% BTW percentage
                             strOutRec = strOutRec & """" & "21.00" & """" & ";"           '"BTW % (0,6,19)";

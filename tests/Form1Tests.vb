@@ -86,9 +86,9 @@ Public Class Form1Tests
         Dim output = Path.Combine(folder, "AcumulusKlanten.csv")
         File.WriteAllLines(input, {
             String.Join(";", Enumerable.Range(0, 56).Select(Function(i) """Feld" & i & """")),
-            CustomerLine(New Dictionary(Of Integer, String) From {{1, "P1"}, {2, "Hosting"}, {24, "NL"}, {26, "Acme BV"}, {14, "Not"}, {16, "Used"}}),
-            CustomerLine(New Dictionary(Of Integer, String) From {{1, "P2"}, {2, "Klant-Hosting"}, {24, "DE"}, {14, "Jan"}, {15, "van"}, {16, "Dijk"}, {17, "Dijk GmbH"}}),
-            CustomerLine(New Dictionary(Of Integer, String) From {{1, "P3"}, {2, "Webspace"}, {24, "BE"}, {14, "Piet"}, {16, "Jansen"}})})
+            CustomerLine(New Dictionary(Of Integer, String) From {{1, "P1"}, {2, "Hosting"}, {25, "NL"}, {26, "Acme BV"}, {14, "Not"}, {16, "Used"}}),
+            CustomerLine(New Dictionary(Of Integer, String) From {{1, "P2"}, {2, "Klant-Hosting"}, {12, "Jan van Dijk"}, {13, "Herr"}, {22, "030 1234"}, {23, "10115"}, {24, "Berlin"}, {25, "DE"}, {14, "Jan"}, {15, "van"}, {16, "Dijk"}, {17, "Dijk GmbH"}}),
+            CustomerLine(New Dictionary(Of Integer, String) From {{1, "P3"}, {2, "Webspace"}, {24, "Brussel"}, {25, "BE"}, {14, "Piet"}, {16, "Jansen"}})})
 
         Dim log = ClickWithDialogs("ButtonKlanten", input, output)
 
@@ -103,6 +103,7 @@ Public Class Form1Tests
         Assert.Equal("""""", record(20))
         Assert.Equal("""Jan van Dijk"";"""";""Dijk GmbH""", String.Join(";", record.Take(3)))
         Assert.Equal("""21.00""", record(18))
+        Assert.Equal({"""Herr""", """10115""", """Berlin""", """DE""", """DE"""}, {record(3), record(6), record(7), record(8), record(16)})
         Assert.Equal({"""Acme BV""", """21.00"""}, {lines(1).Split(";"c)(0), lines(1).Split(";"c)(18)})
         Assert.Equal({"""Piet Jansen""", """0"""}, {lines(3).Split(";"c)(0), lines(3).Split(";"c)(18)})
     End Sub
