@@ -229,6 +229,8 @@ Public Class Form1
                 Catch l_Ex As Exception
                     ' Let the user know what went wrong.
                     TextBox1.AppendText("Exception:" & l_Ex.Message)
+                    StratoFile?.Close()
+                    AcumulusFile?.Close()
                 End Try
 
             End If
@@ -272,9 +274,13 @@ Public Class Form1
         opfd.Filter = "XML files (*.xml)|*.xml|All files (*.*)|*.*"
         If opfd.ShowDialog() = Windows.Forms.DialogResult.OK Then
             XMLFileName = opfd.FileName
-            ' The whole XML file is parsed here, before any output file is chosen. This call sits
-            ' outside the Try below, so its exceptions are not written to TextBox1.
-            xmlStrato.Load(XMLFileName)
+            ' The whole XML file is parsed here, before any output file is chosen.
+            Try
+                xmlStrato.Load(XMLFileName)
+            Catch l_Ex As Exception
+                TextBox1.AppendText("Exception:" & l_Ex.Message)
+                Exit Sub
+            End Try
 
             ' File selected, now let's open the 3 output files
             sfd.Title = "Open output file: Strato bankfacturen csv"
@@ -528,8 +534,8 @@ Public Class Form1
 
                             Next
 
-                            ' These closes flush the writers, and they are only reached when the
-                            ' loop ends without an exception. The counts logged next are the
+                            ' These closes flush the writers; the Catch below closes them when the
+                            ' loop ends with an exception. The counts logged next are the
                             ' records written per file.
                             AcumulusFileBank.Close()
                             AcumulusFileBankNP.Close()
@@ -541,8 +547,16 @@ Public Class Form1
                         Catch l_Ex As Exception
                             ' Let the user know what went wrong.
                             TextBox1.AppendText("Exception:" & l_Ex.Message)
+                            AcumulusFileBank.Close()
+                            AcumulusFileBankNP.Close()
+                            AcumulusFilePayPal.Close()
                         End Try
+                    Else
+                        AcumulusFileBank.Close()
+                        AcumulusFileBankNP.Close()
                     End If
+                Else
+                    AcumulusFileBank.Close()
                 End If
             End If
         End If
