@@ -20,7 +20,6 @@ Public Class Form1
     Private Sub ButtonKlanten_Click(sender As Object, e As EventArgs) Handles ButtonKlanten.Click
         Dim opfd As New OpenFileDialog
         Dim sfd As New SaveFileDialog
-        Dim scala As FileStream = Nothing
         Dim StratoFileName As String
         Dim AcFileName As String
         Dim strOutRec As String
@@ -48,9 +47,8 @@ Public Class Form1
                     StratoFile.ReadLine()
 
                     ' Create new StreamWriters instance.
-                    scala = New FileStream(AcFileName, FileMode.Create)
                     ' FileMode.Create overwrites an existing file of the same name.
-                    AcumulusFile = New StreamWriter(scala)
+                    AcumulusFile = New StreamWriter(New FileStream(AcFileName, FileMode.Create))
 
                     ' First write the Acumulus header
                     AcumulusFile.Write("""(Bedrijfs)Naam1"";" & _
