@@ -246,14 +246,14 @@ Public Class Form1
         Dim AcFileBankNPName As String
         Dim AcFilePayPalName As String
         Dim strOutRec As String
-        Dim interfaceGeldboerDatum As String
-        Dim interfaceGeldboerNaam1 As String
-        Dim interfaceGeldboerNaam2 As String
-        Dim interfaceGeldboerAdres1 As String
-        Dim interfaceGeldboerAdres2 As String
-        Dim interfaceGeldboerPostcode As String
-        Dim interfaceGeldboerPlaats As String
-        Dim interfaceGeldboerEmail As String
+        Dim interfaceDatum As String
+        Dim interfaceDebiteurNaam1 As String
+        Dim interfaceDebiteurNaam2 As String
+        Dim interfaceDebiteurAdres1 As String
+        Dim interfaceDebiteurAdres2 As String
+        Dim interfaceDebiteurPostcode As String
+        Dim interfaceDebiteurPlaats As String
+        Dim interfaceDebiteurEmail As String
         Dim interfaceFactuurNummer As String
         Dim interfaceBtwTarief As String
         Dim interfaceBedragExBtw As String
@@ -331,63 +331,63 @@ Public Class Form1
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("PaidOn")) Then          ' alleen als de rekening betaald is, wordt de datum meegegeven door Strato.
                                     ' Mid keeps the first ten characters, the date part of a
                                     ' yyyy-MM-ddTHH:mm:ss timestamp. Shorter text is kept whole.
-                                    interfaceGeldboerDatum = Mid(stratoXMLOrder.SelectSingleNode("PaidOn").InnerText, 1, 10) '"datum"
+                                    interfaceDatum = Mid(stratoXMLOrder.SelectSingleNode("PaidOn").InnerText, 1, 10) '"datum"
                                     volgorde = OrderStatus.Paid
                                 ElseIf Not IsNothing(stratoXMLOrder.SelectSingleNode("InvoicedOn")) Then
-                                    interfaceGeldboerDatum = Mid(stratoXMLOrder.SelectSingleNode("InvoicedOn").InnerText, 1, 10)
+                                    interfaceDatum = Mid(stratoXMLOrder.SelectSingleNode("InvoicedOn").InnerText, 1, 10)
                                     volgorde = OrderStatus.NotPaid
                                 Else
-                                    interfaceGeldboerDatum = ""
+                                    interfaceDatum = ""
                                     volgorde = OrderStatus.NotInvoiced
                                 End If
 
                                 ' De naam kan bestaan uit Naam1 naam2, of uit contactpersoon en  naam (firma), maar mag niet leeg zijn.
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Company")) Then
-                                    interfaceGeldboerNaam1 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Company").InnerText  ' Company
+                                    interfaceDebiteurNaam1 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Company").InnerText  ' Company
                                     If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/FirstName")) Then
-                                        interfaceGeldboerNaam2 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/FirstName").InnerText & " "  ' firstname
+                                        interfaceDebiteurNaam2 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/FirstName").InnerText & " "  ' firstname
                                     Else
-                                        interfaceGeldboerNaam2 = ""
+                                        interfaceDebiteurNaam2 = ""
                                     End If
                                     If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/LastName")) Then
-                                        interfaceGeldboerNaam2 = interfaceGeldboerNaam2 & stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/LastName").InnerText  ' lastname
+                                        interfaceDebiteurNaam2 = interfaceDebiteurNaam2 & stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/LastName").InnerText  ' lastname
                                     End If
                                 Else
                                     If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/FirstName")) Then
-                                        interfaceGeldboerNaam1 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/FirstName").InnerText & " "  ' firstname
+                                        interfaceDebiteurNaam1 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/FirstName").InnerText & " "  ' firstname
                                     Else
-                                        interfaceGeldboerNaam1 = ""
+                                        interfaceDebiteurNaam1 = ""
                                     End If
                                     If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/LastName")) Then
-                                        interfaceGeldboerNaam1 = interfaceGeldboerNaam1 & stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/LastName").InnerText  ' lastname
+                                        interfaceDebiteurNaam1 = interfaceDebiteurNaam1 & stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/LastName").InnerText  ' lastname
                                     End If
-                                    interfaceGeldboerNaam2 = "" ' leeg
+                                    interfaceDebiteurNaam2 = "" ' leeg
                                 End If
 
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Street")) Then
-                                    interfaceGeldboerAdres1 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Street").InnerText  ' street
+                                    interfaceDebiteurAdres1 = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Street").InnerText  ' street
                                 Else
-                                    interfaceGeldboerAdres1 = ""
+                                    interfaceDebiteurAdres1 = ""
                                 End If
 
-                                interfaceGeldboerAdres2 = "" 'leeg
+                                interfaceDebiteurAdres2 = "" 'leeg
 
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Zipcode")) Then
-                                    interfaceGeldboerPostcode = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Zipcode").InnerText ' zipcode
+                                    interfaceDebiteurPostcode = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/Zipcode").InnerText ' zipcode
                                 Else
-                                    interfaceGeldboerPostcode = ""
+                                    interfaceDebiteurPostcode = ""
                                 End If
 
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/City")) Then
-                                    interfaceGeldboerPlaats = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/City").InnerText ' city
+                                    interfaceDebiteurPlaats = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/City").InnerText ' city
                                 Else
-                                    interfaceGeldboerPlaats = ""
+                                    interfaceDebiteurPlaats = ""
                                 End If
 
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/EMail")) Then
-                                    interfaceGeldboerEmail = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/EMail").InnerText
+                                    interfaceDebiteurEmail = stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/EMail").InnerText
                                 Else
-                                    interfaceGeldboerEmail = ""
+                                    interfaceDebiteurEmail = ""
                                 End If
 
                                 ' SelectSingleNode returns only the first Invoice, so with several
@@ -477,14 +477,14 @@ Public Class Form1
 
                                 ' Values are written without quoting or escaping, so a ";" inside
                                 ' a name or address shifts every later column.
-                                strOutRec = interfaceGeldboerDatum & ";"
-                                strOutRec = strOutRec & interfaceGeldboerNaam1 & ";"
-                                strOutRec = strOutRec & interfaceGeldboerNaam2 & ";"
-                                strOutRec = strOutRec & interfaceGeldboerAdres1 & ";"
-                                strOutRec = strOutRec & interfaceGeldboerAdres2 & ";"
-                                strOutRec = strOutRec & interfaceGeldboerPostcode & ";"
-                                strOutRec = strOutRec & interfaceGeldboerPlaats & ";"
-                                strOutRec = strOutRec & interfaceGeldboerEmail & ";"
+                                strOutRec = interfaceDatum & ";"
+                                strOutRec = strOutRec & interfaceDebiteurNaam1 & ";"
+                                strOutRec = strOutRec & interfaceDebiteurNaam2 & ";"
+                                strOutRec = strOutRec & interfaceDebiteurAdres1 & ";"
+                                strOutRec = strOutRec & interfaceDebiteurAdres2 & ";"
+                                strOutRec = strOutRec & interfaceDebiteurPostcode & ";"
+                                strOutRec = strOutRec & interfaceDebiteurPlaats & ";"
+                                strOutRec = strOutRec & interfaceDebiteurEmail & ";"
                                 strOutRec = strOutRec & "1" & ";"
                                 ' The shop's invoice number fills both factuurID and
                                 ' factuurnummer. It is empty when the order has no Invoice
