@@ -258,7 +258,7 @@ Public Class Form1
         Dim interfaceBtwTarief As String
         Dim interfaceBedragExBtw As String
         Dim interfaceBedragInBtw As String
-        Dim interfaceTypeIs42 As String
+        Dim interfaceFactuurType As String
         Dim interfaceLand As String
         Dim interfaceBtwNummer As String
         Dim PayPal As String
@@ -439,19 +439,19 @@ Public Class Form1
                                             ' CDbl throws on non-numeric TotalTax, which ends the
                                             ' whole conversion through the Catch below.
                                             If CDbl(strInRec) <> 0 Then  ' er is BTW berekend
-                                                interfaceTypeIs42 = "1"      '42 is ICP  (leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU)
+                                                interfaceFactuurType = "1"      '42 is ICP  (leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU)
                                             Else
-                                                interfaceTypeIs42 = "3"      'Ondn diensten
+                                                interfaceFactuurType = "3"      'Ondn diensten
                                             End If
                                         Else
-                                            interfaceTypeIs42 = "1"      '42 is ICP  (leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU)
+                                            interfaceFactuurType = "1"      '42 is ICP  (leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU)
                                         End If
                                     Else    ' BTW buiten de EU (vrijgesteld)
-                                        interfaceTypeIs42 = "4"  ' 41 BTW verlegd
+                                        interfaceFactuurType = "4"  ' 41 BTW verlegd
                                     End If
 
                                 Else        ' geen TaxArea
-                                    interfaceTypeIs42 = "1"
+                                    interfaceFactuurType = "1"
                                 End If
 
 
@@ -502,7 +502,7 @@ Public Class Form1
                                 strOutRec = strOutRec & "1" & ";"         ' Aantal
                                 strOutRec = strOutRec & interfaceBedragExBtw & ";"
                                 strOutRec = strOutRec & interfaceBedragInBtw & ";"             ' BedragInclBtw
-                                strOutRec = strOutRec & interfaceTypeIs42 & ";"                ' 42=EU,3=leveringen binnen de EU binnen ondernemersregeling btw    4=Buiten de EU  1= leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU
+                                strOutRec = strOutRec & interfaceFactuurType & ";"                ' 42=EU,3=leveringen binnen de EU binnen ondernemersregeling btw    4=Buiten de EU  1= leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU
                                 strOutRec = strOutRec & interfaceLand & ";"                     ' land van de ontvanger van de goederen/diensten (gewoon het billto land?)
                                 strOutRec = strOutRec & interfaceBtwNummer & ";"               'BtwNummer
                                 strOutRec = strOutRec & "Product"                              ' ICP soort
