@@ -261,7 +261,7 @@ Public Class Form1
         Dim interfaceFactuurType As String
         Dim interfaceLand As String
         Dim interfaceBtwNummer As String
-        Dim PayPal As String
+        Dim betaalmethode As String
         Dim stratoOrderNum As String
         Dim bankFactCount As Integer = 0
         Dim bankFactNPCount As Integer = 0
@@ -464,9 +464,9 @@ Public Class Form1
                                 ' "?" marks a missing payment Id. It never equals the PayPal text
                                 ' below, so such a paid order goes to the bank file.
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("LineItems/LineItemPayment/Id")) Then
-                                    PayPal = stratoXMLOrder.SelectSingleNode("LineItems/LineItemPayment/Id").InnerText ' betaalmethode
+                                    betaalmethode = stratoXMLOrder.SelectSingleNode("LineItems/LineItemPayment/Id").InnerText ' betaalmethode
                                 Else
-                                    PayPal = "?"
+                                    betaalmethode = "?"
                                 End If
 
                                 If Not IsNothing(stratoXMLOrder.SelectSingleNode("Addresses/BillingAddress/VATID")) Then
@@ -511,7 +511,7 @@ Public Class Form1
                                     Case OrderStatus.Paid
                                         ' The payment Id must match this text exactly. Every other
                                         ' paid order is counted as a bank invoice.
-                                        If PayPal = "PayPal Websitebetalingen Express" Then
+                                        If betaalmethode = "PayPal Websitebetalingen Express" Then
                                             AcumulusFilePayPal.WriteLine(strOutRec)
                                             payPalFactCount = payPalFactCount + 1
                                         Else                                          ' hier de boekingen van het bankrekening waarvan de factuur al betaald is.
