@@ -502,7 +502,7 @@ Public Class Form1
                                 strOutRec = strOutRec & "1" & ";"         ' Aantal
                                 strOutRec = strOutRec & interfaceBedragExBtw & ";"
                                 strOutRec = strOutRec & interfaceBedragInBtw & ";"             ' BedragInclBtw
-                                strOutRec = strOutRec & interfaceFactuurType & ";"                ' 42=EU,3=leveringen binnen de EU binnen ondernemersregeling btw    4=Buiten de EU  1= leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU
+                                strOutRec = strOutRec & interfaceFactuurType & ";"             ' 42=EU,3=leveringen binnen de EU binnen ondernemersregeling btw    4=Buiten de EU  1= leveringen binnen de EU (ICP) minimaal 10000 =  Levering van diensten 2016+ EU
                                 strOutRec = strOutRec & interfaceLand & ";"                     ' land van de ontvanger van de goederen/diensten (gewoon het billto land?)
                                 strOutRec = strOutRec & interfaceBtwNummer & ";"               'BtwNummer
                                 strOutRec = strOutRec & "Product"                              ' ICP soort
